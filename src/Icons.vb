@@ -62,6 +62,160 @@ Partial Public Class Icons
     Private DefaultIcon As Bitmap
     Private DefaultContact As Bitmap
 
+    Public Sub New(ByVal Pos As Rectangle)
+        Position = Pos
+        DestPosition = Pos
+        IconSize = New Size(Config.SettingsOps.GetSetting("IconWidth") / Config.DimScale, Config.SettingsOps.GetSetting("IconHeight") / Config.DimScale)
+        FntIcon = New Font(CStr(Config.SettingsOps.GetSetting("FontName")), 7, FontStyle.Regular)
+        SelBmp = Config.LoadGfx("Sel.png")
+        PageOn = Config.LoadGfx("PageOn.png")
+        PageOff = Config.LoadGfx("PageOff.png")
+        BackIconsText = Config.LoadGfx("BackIconsText.png")
+        BackMenu = Config.LoadGfx("BackMenu.png")
+        RectBackMenu = New Rectangle(0, Config.MenuRect1.Top - 380 / Config.DimScale, Pos.Width, 380 / Config.DimScale)
+        RenIcon = Config.LoadGfx("RenIcon.png")
+        CustIcon = Config.LoadGfx("CustIcon.png")
+        DelIcon = Config.LoadGfx("DelIcon.png")
+        DefaultIcon = Config.LoadGfx("DefaultIcon.png")
+        DefaultContact = Config.LoadGfx("DefaultContact.png")
+        IconClicked = -1
+        MoveIcon = -1
+        MoveOverIcon = -1
+        PageActive = 1
+        InitializeIcons(False)
+    End Sub
+
+    Public Sub SetPosition(ByVal Pos As Point)
+        m_Position.Location = Pos
+    End Sub
+
+    Public Sub SetDestination(ByVal Pos As Point)
+        m_DestPosition.Location = Pos
+    End Sub
+
+    ''' <summary>
+    ''' Lays the icons out in pages of as many cells as fit above the page dots and the soft keys,
+    ''' and draws one bitmap a page. ShowLastPage (after icons were added) shows the last page.
+    ''' </summary>
+    Public Sub InitializeIcons(ByVal ShowLastPage As Boolean)
+        Dim ShowNames As Boolean = CBool(Config.SettingsOps.GetSetting("ShowNameIcons"))
+        Dim NumCols As Integer = Math.Max(1, Position.Width \ (IconSize.Width + CInt(24 / Config.DimScale)))
+        IconSpaceBySide = New Size((Position.Width \ NumCols - IconSize.Width) \ 2, 10 / Config.DimScale)
+        Dim CellSize As New Size(IconSize.Width + IconSpaceBySide.Width * 2, IconSize.Height + IconSpaceBySide.Height * 2)
+        ' Two lines for the names.
+        If ShowNames Then CellSize.Height += FntIcon.Height * 2
+        NumIconsXPage = Math.Max(1, NumCols * ((Config.MenuRect1.Top - CInt(40 / Config.DimScale)) \ CellSize.Height))
+        NumPages = Math.Max(1, (Config.SettingsOps.Icons.Count + NumIconsXPage - 1) \ NumIconsXPage)
+        If ShowLastPage Or PageActive > NumPages Then PageActive = NumPages
+        If PageActive < 1 Then PageActive = 1
+
+        If CollPages IsNot Nothing Then
+            For Each bmp As Bitmap In CollPages
+                bmp.Dispose()
+            Next
+        End If
+        CollPages = New List(Of Bitmap)
+        For i As Integer = 1 To NumPages
+            CollPages.Add(New Bitmap(Position.Width, Position.Height))
+        Next
+
+        Dim StrFormCenter As New StringFormat
+        StrFormCenter.Alignment = StringAlignment.Center
+        For i As Integer = 0 To Config.SettingsOps.Icons.Count - 1
+            Dim curIcon As MyIcon = Config.SettingsOps.Icons.Item(i)
+            Dim Cell As Integer = i Mod NumIconsXPage
+            curIcon.Position = New Rectangle((Cell Mod NumCols) * CellSize.Width + IconSpaceBySide.Width, _
+                                             (Cell \ NumCols) * CellSize.Height + IconSpaceBySide.Height, IconSize.Width, IconSize.Height)
+            Using g As Graphics = Graphics.FromImage(CollPages(i \ NumIconsXPage))
+                Dim Img As Bitmap = IconImage(curIcon)
+                Config.ia.SetColorKey(Img.GetPixel(0, 0), Img.GetPixel(0, 0))
+                g.DrawImage(Img, curIcon.Position, 0, 0, Img.Width, Img.Height, GraphicsUnit.Pixel, Config.ia)
+                If ShowNames Then
+                    Utility.TextWrap(g, curIcon.Name, FntIcon, New SolidBrush(Color.White), StrFormCenter, _
+                        New Point(curIcon.Position.X + IconSize.Width \ 2, curIcon.Position.Bottom), IconSize.Width)
+                End If
+                ' The mark of the edit mode on the icon's corner.
+                Dim Mark As Bitmap = Nothing
+                If RenActive Then
+                    Mark = RenIcon
+                ElseIf CustActive Then
+                    Mark = CustIcon
+                ElseIf DelActive Then
+                    Mark = DelIcon
+                End If
+                If Mark IsNot Nothing Then
+                    Config.ia.SetColorKey(Mark.GetPixel(0, 0), Mark.GetPixel(0, 0))
+                    g.DrawImage(Mark, New Rectangle(curIcon.Position.Location, New Size(Mark.Width / Config.DimScale, Mark.Height / Config.DimScale)), _
+                                0, 0, Mark.Width, Mark.Height, GraphicsUnit.Pixel, Config.ia)
+                End If
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The icon's own picture, else the default one of a contact ("Call:" link) or of a program.
+    ''' </summary>
+    Private Function IconImage(ByVal curIcon As MyIcon) As Bitmap
+        If curIcon.BitmapImage IsNot Nothing Then Return curIcon.BitmapImage
+        If curIcon.Link.ToLower.StartsWith("call:") Then Return DefaultContact
+        Return DefaultIcon
+    End Function
+
+    Public Sub Draw(ByVal g As Graphics)
+        g.Clear(Color.FromArgb(CInt(Config.SettingsOps.GetSetting("BackColorIconsPage"))))
+
+        If Config.SettingsOps.Icons.Count = 0 Then
+            ' A light runs along the hint while there are no icons.
+            Dim Hint As String = "Menu > Add to add icons"
+            Dim HintSize As Size = g.MeasureString(Hint, FntIcon).ToSize
+            Dim HintRect As New Rectangle(0, (Position.Height - BackIconsText.Height / Config.DimScale) / 2, Position.Width, BackIconsText.Height / Config.DimScale)
+            g.DrawImage(BackIconsText, HintRect)
+            Utility.WriteTextLights(g, Hint, FntIcon, New Point((Position.Width - HintSize.Width) \ 2, HintRect.Top + (HintRect.Height - HintSize.Height) \ 2), NoIconsLettAct, 2)
+        Else
+            ' During a swipe or slide the neighbouring page shows beside the active one.
+            g.DrawImage(CollPages(PageActive - 1), PagePos.X, 0)
+            If PagePos.X > 0 And PageActive > 1 Then g.DrawImage(CollPages(PageActive - 2), PagePos.X - Position.Width, 0)
+            If PagePos.X < 0 And PageActive < NumPages Then g.DrawImage(CollPages(PageActive), PagePos.X + Position.Width, 0)
+        End If
+
+        ' Page dots, centred above the soft keys.
+        Dim DotSize As New Size(PageOn.Width / Config.DimScale, PageOn.Height / Config.DimScale)
+        Dim DotsLeft As Integer = (Position.Width - (NumPages * 2 - 1) * DotSize.Width) \ 2
+        For i As Integer = 1 To NumPages
+            Dim Dot As Bitmap = PageOff
+            If i = PageActive Then Dot = PageOn
+            g.DrawImage(Dot, New Rectangle(DotsLeft + (i - 1) * DotSize.Width * 2, Config.MenuRect1.Top - (40 / Config.DimScale + DotSize.Height) / 2, _
+                                           DotSize.Width, DotSize.Height))
+        Next
+
+        ' The icon being moved follows the finger, over the icon it would be dropped on.
+        If MoveActive And MoveIcon >= 0 And Not MovePoint.IsEmpty Then
+            If MoveOverIcon >= 0 Then
+                Dim SelRect As Rectangle = Config.SettingsOps.Icons.Item(MoveOverIcon).Position
+                SelRect.Inflate(IconSpaceBySide.Width, IconSpaceBySide.Height)
+                Config.ia.SetColorKey(SelBmp.GetPixel(0, 0), SelBmp.GetPixel(0, 0))
+                g.DrawImage(SelBmp, SelRect, 0, 0, SelBmp.Width, SelBmp.Height, GraphicsUnit.Pixel, Config.ia)
+            End If
+            Dim Img As Bitmap = IconImage(Config.SettingsOps.Icons.Item(MoveIcon))
+            Config.ia.SetColorKey(Img.GetPixel(0, 0), Img.GetPixel(0, 0))
+            g.DrawImage(Img, New Rectangle(MovePoint.X - IconSize.Width \ 2, MovePoint.Y - IconSize.Height \ 2, IconSize.Width, IconSize.Height), _
+                        0, 0, Img.Width, Img.Height, GraphicsUnit.Pixel, Config.ia)
+        End If
+
+        If ShowMenu Then
+            ' The cells that MouseClick tests: the icons' entries on the left, the general ones on
+            ' the right.
+            Dim MenuEntries() As String = {"Add", "Rename", "Customize", "Move", "Delete", "", "Settings", "Donate", "About", "Exit"}
+            Dim MenuEntriesTop() As Integer = {5, 85, 155, 230, 305}
+            g.DrawImage(BackMenu, RectBackMenu)
+            For i As Integer = 0 To MenuEntries.Length - 1
+                Dim RectMenu As New Rectangle(IIf(i < 5, 15, 240) / Config.DimScale, MenuEntriesTop(i Mod 5) / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                RectMenu.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                Utility.WriteShadowText(g, MenuEntries(i), FntIcon, Color.White, Color.Black, RectMenu, 0, CInt(2 / Config.DimScale), True)
+            Next
+        End If
+    End Sub
+
     Public Sub DrawBmp()
 
         'Images are dispose later!
@@ -215,6 +369,7 @@ Partial Public Class Icons
                 If NumIconsV > Config.SettingsOps.Icons.Count Then NumIconsV = Config.SettingsOps.Icons.Count
 
                 If NumIconsV > 0 Then
+                    IconClicked = -1
                     For i = (PageActive - 1) * NumIconsXPage To NumIconsV - 1
                         If Config.SettingsOps.Icons.Item(i).Position.Contains(PosMouse.X, PosMouse.Y) Then
                             IconClicked = i

@@ -38,6 +38,148 @@ Partial Public Class ScrollList
             m_AddedRows = value
         End Set
     End Property
+    Public Sub New(ByVal Pos As Rectangle)
+        m_Position = Pos
+        m_DestPosition = Pos
+        m_AddedRows = New List(Of String)
+        Title = String.Empty
+        ShowExts = String.Empty
+
+        ' From the top: the title bar, the tabs, the rows, the path bar and the soft keys.
+        Dim TabWidth As Integer = Pos.Width \ 4
+        rectFiles = New Rectangle(0, 40.0F / DimScale, TabWidth, 60.0F / DimScale)
+        rectContacts = New Rectangle(TabWidth, rectFiles.Top, TabWidth, rectFiles.Height)
+        rectFavorites = New Rectangle(TabWidth * 2, rectFiles.Top, TabWidth, rectFiles.Height)
+        rectAdded = New Rectangle(TabWidth * 3, rectFiles.Top, Pos.Width - TabWidth * 3, rectFiles.Height)
+        PathFilesRect = New Rectangle(20.0F / DimScale, MenuRect1.Top - 40.0F / DimScale, Pos.Width - 20.0F / DimScale, 40.0F / DimScale)
+        ListRect = New Rectangle(0, rectFiles.Bottom, Pos.Width, PathFilesRect.Top - rectFiles.Bottom)
+        RowSize = New Size(ListRect.Width, 80.0F / DimScale)
+        IconSize = New Size(60.0F / DimScale, 60.0F / DimScale)
+        NumRowsScreen = ListRect.Height \ RowSize.Height
+        PosYList = ListRect.Top
+        DestYList = ListRect.Top
+
+        FntRow = New Font(CStr(SettingsOps.GetSetting("FontName")), 8, FontStyle.Regular)
+        FntRowBold = New Font(FntRow, FontStyle.Bold)
+        ColBack = Color.White
+        ColRow = Color.White
+        ColAltRow = Color.Gainsboro
+        ColSelRow = Color.LightSkyBlue
+        ColFntTop = Color.White
+        ColFntTopDisabled = Color.Gray
+        ColFntTopShadow = Color.Black
+        ColFntBottom = Color.White
+        ColFntBottomShadow = Color.Black
+        ColTop = Color.Black
+        ColBottom = Color.DimGray
+
+        btnCancel = LoadGfx("btnCancel.png")
+        bmpUp = LoadGfx("Up.png")
+        bmpDir = LoadGfx("Dir.png")
+        bmpUnk = LoadGfx("Unk.png")
+        bmpExe = LoadGfx("Exe.png")
+        bmpHtm = LoadGfx("Htm.png")
+        bmpImm = LoadGfx("Imm.png")
+        bmpLib = LoadGfx("Lib.png")
+        bmpMov = LoadGfx("Mov.png")
+        bmpSnd = LoadGfx("Snd.png")
+        bmpTxt = LoadGfx("Txt.png")
+        bmpZip = LoadGfx("Zip.png")
+        ' The tab pictures are drawn at their own size: fit them to the tabs.
+        TopBar = New Bitmap(LoadGfx("TopBar.png"), rectFiles.Size)
+        TopBarPushed = New Bitmap(LoadGfx("TopBarPushed.png"), rectFiles.Size)
+    End Sub
+
+    Public Sub SetPosition(ByVal Pos As Point)
+        m_Position.Location = Pos
+    End Sub
+
+    Public Sub SetDestination(ByVal Pos As Point)
+        m_DestPosition.Location = Pos
+    End Sub
+
+    ''' <summary>
+    ''' Fills the list of a tab: "Files" (a folder, the root when PathList is empty), "Favorites",
+    ''' "Contacts", "Added" (the selected rows), or "" for the first active tab. Rows lie top to
+    ''' bottom from ListRect.Top in the order of their keys.
+    ''' </summary>
+    Public Sub CreateList(ByVal Type As String, ByVal PathList As String)
+        If Type = String.Empty Then
+            If FilesActive Then
+                Type = "Files"
+            ElseIf ContactsActive Then
+                Type = "Contacts"
+            Else
+                Type = "Favorites"
+            End If
+        End If
+        TypeList = Type
+        ListRows = New SortedList(Of String, Object)
+        LastRect = New Rectangle(ListRect.Left, ListRect.Top, ListRect.Width, 0)
+
+        Select Case Type
+            Case "Files", "Favorites"
+                If PathList = String.Empty And Type = "Favorites" Then PathList = Environment.GetFolderPath(Environment.SpecialFolder.Favorites)
+                If PathList = String.Empty Then PathList = Path.DirectorySeparatorChar
+                PathFiles = PathList
+                ' The up row, then the folders, then the files of the extensions in ShowExts (all
+                ' when it is empty). A folder that can't be read lists nothing more.
+                Dim Rows As New List(Of MyFile)
+                If Path.GetPathRoot(PathFiles) <> PathFiles Then Rows.Add(New MyFile(0, Utility.GetParentDir(PathFiles), ".."))
+                Try
+                    Dim Dirs() As String = Directory.GetDirectories(PathFiles)
+                    Array.Sort(Dirs, StringComparer.OrdinalIgnoreCase)
+                    For Each curDir As String In Dirs
+                        Rows.Add(New MyFile(1, curDir))
+                    Next
+                    Dim Files() As String = Directory.GetFiles(PathFiles)
+                    Array.Sort(Files, StringComparer.OrdinalIgnoreCase)
+                    For Each curPath As String In Files
+                        If ShowExts = String.Empty OrElse Array.IndexOf(ShowExts.Split(";"c), Path.GetExtension(curPath).ToLower) >= 0 Then
+                            Rows.Add(New MyFile(2, curPath))
+                        End If
+                    Next
+                Catch ex As Exception
+                End Try
+                For Each curFile As MyFile In Rows
+                    curFile.Rect = NextRow()
+                    ListRows.Add(ListRows.Count.ToString("D5"), curFile)
+                Next
+                LoadIcon()
+
+            Case "Contacts"
+                PathFiles = String.Empty
+                ' A row for each phone number of each contact.
+                Dim TypesN() As String = {"Mobile", "Home", "Work"}
+                Dim OlS As New Microsoft.WindowsMobile.PocketOutlook.OutlookSession
+                For Each c In OlS.Contacts.Items
+                    Dim Numbers() As String = {c.MobileTelephoneNumber, c.HomeTelephoneNumber, c.BusinessTelephoneNumber}
+                    For n As Integer = 0 To Numbers.Length - 1
+                        If Numbers(n) <> String.Empty Then
+                            Dim curContact As New MyContact(c.FileAs, TypesN(n), Numbers(n))
+                            curContact.Rect = NextRow()
+                            ListRows.Add(ListRows.Count.ToString("D5"), curContact)
+                        End If
+                    Next
+                Next
+                OlS.Dispose()
+
+            Case "Added"
+                PathFiles = String.Empty
+                For Each s As String In AddedRows
+                    ListRows.Add((ListRows.Count + 1).ToString("D3") & " - " & s, NextRow())
+                Next
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' The place of the next row, under the last one.
+    ''' </summary>
+    Private Function NextRow() As Rectangle
+        LastRect = New Rectangle(ListRect.Left, ListRect.Top + ListRows.Count * RowSize.Height, RowSize.Width, RowSize.Height)
+        Return LastRect
+    End Function
+
     Public Sub Draw(ByVal g As Graphics)
 
         g.Clear(ColBack)

@@ -69,8 +69,12 @@ Module Utility
 
         Using g As Graphics = Graphics.FromImage(Immagine)
             ' Copies rect from gx's surface to the new bitmap at 0,0; the caller owns the returned
-            ' bitmap.
-            BitBlt(g.GetHdc, 0, 0, rect.Width, rect.Height, gx.GetHdc, rect.Left, rect.Top, SRCCOPY)
+            ' bitmap. Both device contexts are released before the Graphics are used again.
+            Dim hdcDest As IntPtr = g.GetHdc
+            Dim hdcSrc As IntPtr = gx.GetHdc
+            BitBlt(hdcDest, 0, 0, rect.Width, rect.Height, hdcSrc, rect.Left, rect.Top, SRCCOPY)
+            gx.ReleaseHdc(hdcSrc)
+            g.ReleaseHdc(hdcDest)
         End Using
 
         Return Immagine
@@ -548,17 +552,17 @@ Module Utility
     Function GetParentDir(ByVal Dir As String) As String
         Dim RetDir As String = String.Empty
 
-        ' "\Windows\Start Menu" gives "\Windows", "\Windows" gives "\", "\" is returned as is,
-        ' "\Windows\" gives "\Windows", and a name without a backslash gives an empty string.
-        Dim Tree() As String = Dir.Split("\"c)
+        ' With "/" as the separator: "/usr/share" gives "/usr", "/usr" gives "/", "/" is returned as
+        ' is, "/usr/" gives "/usr", and a name without a separator gives an empty string.
+        Dim Tree() As String = Dir.Split(Path.DirectorySeparatorChar)
         If Tree.Length = 2 AndAlso Tree(1) = String.Empty Then
             RetDir = Dir
         Else
             For x As Integer = 0 To Tree.Length - 2
-                RetDir &= Tree(x) & "\"
+                RetDir &= Tree(x) & Path.DirectorySeparatorChar
             Next
 
-            If RetDir.Length > 1 AndAlso RetDir.EndsWith("\") Then
+            If RetDir.Length > 1 AndAlso RetDir.EndsWith(Path.DirectorySeparatorChar) Then
                 RetDir = RetDir.Substring(0, RetDir.Length - 1)
             End If
         End If

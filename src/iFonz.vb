@@ -32,6 +32,130 @@ Partial Public Class iFonz
         Application.Run(iFonz)
     End Sub
 
+    Private Sub iFonz_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Config.SettingsOps = New Settings(IO.Path.Combine(Config.DirProgram, "Settings.xml"))
+        Config.SettingsOps.Load(True, True)
+
+        ' Sizes are written for a 480 pixels wide screen and divided by DimScale.
+        FormSize = Me.ClientSize
+        Config.DimScale = 480 / FormSize.Width
+        Config.AnimationsSpeed = Config.SettingsOps.GetSetting("AnimationsSpeed") / Config.DimScale
+        FntMenu = New Font(CStr(Config.SettingsOps.GetSetting("FontName")), 9, FontStyle.Bold)
+
+        ' The two soft keys share the bottom row, left and right.
+        Dim MenuHeight As Integer = 60 / Config.DimScale
+        Config.MenuRect1 = New Rectangle(0, FormSize.Height - MenuHeight, FormSize.Width \ 2, MenuHeight)
+        Config.MenuRect2 = New Rectangle(FormSize.Width \ 2, FormSize.Height - MenuHeight, FormSize.Width - FormSize.Width \ 2, MenuHeight)
+        Menu1 = Config.LoadGfx("Menu1.png")
+        Menu2 = Config.LoadGfx("Menu2.png")
+        MenuPush1 = Config.LoadGfx("MenuPush1.png")
+        MenuPush2 = Config.LoadGfx("MenuPush2.png")
+
+        ' The ticker enters from the right edge over a dark strip that OnPaint blends in.
+        Config.InfoStartText = Me.Text & "  v" & Application.ProductVersion
+        Config.InfoStartPos = FormSize.Width
+        Config.InfoStartBackBmp = New Bitmap(FormSize.Width, MenuHeight)
+        Using g As Graphics = Graphics.FromImage(Config.InfoStartBackBmp)
+            g.Clear(Color.Black)
+        End Using
+
+        tmr = New System.Windows.Forms.Timer
+        tmr.Interval = 100
+
+        ' The first page slides in over the desktop: home from the left, or the icons from the right.
+        If CBool(Config.SettingsOps.GetSetting("StartWithIcons")) Then
+            IconsPage = New Icons(New Rectangle(FormSize.Width, 0, FormSize.Width, FormSize.Height))
+            IconsPage.SetPosition(New Point(FormSize.Width, 0))
+            IconsPage.SetDestination(New Point(0, 0))
+            IconsPage.NoIconsLettAct = -4
+            IconsPage.DrawBmp()
+            FrontPage = "Icons"
+        Else
+            HomePage = New Home(New Rectangle(0, 0, FormSize.Width, FormSize.Height))
+            HomePage.SetPosition(New Point(-FormSize.Width, 0))
+            HomePage.SetDestination(New Point(0, 0))
+            HomePage.DrawBmp()
+            FrontPage = "Home"
+        End If
+        BackPage = "Windows"
+    End Sub
+
+    Private Sub tmr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmr.Tick
+        Select Case FrontPage
+            Case "Home"
+                HomePage.SetPosition(MoveTo(HomePage.Position.Location, HomePage.DestPosition.Location))
+                HomePage.Tick()
+                Config.MenuTxt1 = "Icons"
+                Config.MenuTxt2 = "Menu"
+            Case "Icons"
+                IconsPage.SetPosition(MoveTo(IconsPage.Position.Location, IconsPage.DestPosition.Location))
+                IconsPage.Tick()
+                ' In an edit mode the left key ends it and the menu stays shut.
+                If IconsPage.RenActive Or IconsPage.CustActive Or IconsPage.MoveActive Or IconsPage.DelActive Then
+                    Config.MenuTxt1 = "Done"
+                    Config.MenuTxt2 = String.Empty
+                Else
+                    Config.MenuTxt1 = "Home"
+                    Config.MenuTxt2 = "Menu"
+                End If
+                ' Adding, or customizing a tapped icon, opens the list once the page is at rest.
+                If IconsPage.Position = IconsPage.DestPosition Then
+                    If IconsPage.AddActive Then
+                        OpenScrollList(True)
+                    ElseIf IconsPage.CustActive AndAlso IconsPage.IconClicked >= 0 Then
+                        OpenScrollList(False)
+                    End If
+                End If
+            Case "ScrollList"
+                ' Done (OnPaint) leaves the list below the form: the icons page is in front again.
+                If ScrollListPage.DestPosition.Y = FormSize.Height Then
+                    FrontPage = "Icons"
+                    BackPage = "Windows"
+                Else
+                    ScrollListPage.SetPosition(MoveTo(ScrollListPage.Position.Location, ScrollListPage.DestPosition.Location))
+                    ScrollListPage.Tick()
+                End If
+                Config.MenuTxt1 = "Done"
+                Config.MenuTxt2 = String.Empty
+        End Select
+        Me.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' One tick of a page's slide: a step of AnimationsSpeed toward Dest, landing exactly on it.
+    ''' </summary>
+    Private Function MoveTo(ByVal Pos As Point, ByVal Dest As Point) As Point
+        Dim Stp As Point = Utility.FormMoveTo(Pos, Dest, Config.AnimationsSpeed)
+        If Math.Abs(Dest.X - Pos.X) <= Config.AnimationsSpeed Then Stp.X = Dest.X - Pos.X
+        If Math.Abs(Dest.Y - Pos.Y) <= Config.AnimationsSpeed Then Stp.Y = Dest.Y - Pos.Y
+        Return New Point(Pos.X + Stp.X, Pos.Y + Stp.Y)
+    End Function
+
+    ''' <summary>
+    ''' Slides the picker list up over the icons page: every tab and many picks for adding icons,
+    ''' or a single picture file for the icon being customized.
+    ''' </summary>
+    Private Sub OpenScrollList(ByVal Adding As Boolean)
+        ScrollListPage = New ScrollList(New Rectangle(0, FormSize.Height, FormSize.Width, FormSize.Height))
+        With ScrollListPage
+            .FilesActive = True
+            .ContactsActive = Adding
+            .FavoritesActive = Adding AndAlso IO.Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Favorites))
+            .MultipleSelection = Adding
+            If Adding Then
+                .Title = "Add icons"
+            Else
+                .Title = "Choose a picture"
+                .ShowExts = ".bmp;.jpg;.png;.gif;.tga;.tif;.tiff;.jpeg;.2bp"
+            End If
+            .CreateList("Files", "")
+            .SetDestination(New Point(0, 0))
+            .DrawBmp()
+        End With
+        BackPage = "Icons"
+        FrontPage = "ScrollList"
+    End Sub
+
     Private Sub iFonz_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
         If WindowsBmp IsNot Nothing Then
             WindowsBmp.Dispose()
@@ -236,7 +360,7 @@ Partial Public Class iFonz
                                                     ' The path length in the cache name keeps same-named
                                                     ' files from different folders apart. For example,
                                                     ' "\Windows\calc.exe" becomes "calc17.png".
-                                                    IconImage = IO.Path.Combine(Config.DirProgram, "IconsCache\" & _
+                                                    IconImage = IO.Path.Combine(Config.DirProgram, "IconsCache", _
                                                     IconName & tmpVal.Length & ".png")
                                                     tmpBmp.Save(IconImage, Drawing.Imaging.ImageFormat.Png)
                                                     tmpBmp.Dispose()
@@ -258,7 +382,7 @@ Partial Public Class iFonz
                                                         CInt(Config.SettingsOps.GetSetting("IconWidth")), _
                                                         CInt(Config.SettingsOps.GetSetting("IconHeight")), False)
                                                         If tmpBmp Is Nothing Then Exit For
-                                                        IconImage = IO.Path.Combine(Config.DirProgram, "ContactsCache\" & _
+                                                        IconImage = IO.Path.Combine(Config.DirProgram, "ContactsCache", _
                                                         IconName & ".png")
                                                         tmpBmp.Save(IconImage, Drawing.Imaging.ImageFormat.Png)
                                                         tmpBmp.Dispose()
@@ -350,6 +474,16 @@ Partial Public Class iFonz
     ''' Left empty because OnPaint covers the whole form, so no background erase is needed.
     ''' </summary>
     Protected Overrides Sub OnPaintBackground(ByVal e As System.Windows.Forms.PaintEventArgs)
+    End Sub
+
+    Private Sub iFonz_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        MouseIni = New Point(e.X, e.Y)
+        Select Case FrontPage
+            Case "Icons"
+                IconsPage.MouseDown(MouseIni)
+            Case "ScrollList"
+                ScrollListPage.MouseDown(MouseIni)
+        End Select
     End Sub
 
     Private Sub iFonz_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
