@@ -45,22 +45,27 @@ Module Program
     End Sub
 
     ''' <summary>
-    ''' An executable script that writes the file Mark when it runs.
+    ''' An executable script at a lower-case path (icons' links are lower-cased) that writes the
+    ''' file Name.ran when it runs.
     ''' </summary>
-    Public Function Script(ByVal Name As String, ByVal Mark As String) As String
-        Dim ScriptPath As String = IO.Path.Combine(Dir, Name)
-        IO.File.WriteAllText(ScriptPath, "#!/bin/sh" & vbLf & "touch '" & Mark & "'" & vbLf)
+    Public Function Script(ByVal Name As String) As String
+        Dim ScriptPath As String = IO.Path.Combine("/tmp", "jalveto-" & Name & ".sh")
+        IO.File.WriteAllText(ScriptPath, "#!/bin/sh" & vbLf & "touch '" & Ran(ScriptPath) & "'" & vbLf)
         Process.Start("chmod", "+x " & ScriptPath).WaitForExit()
-        If IO.File.Exists(Mark) Then IO.File.Delete(Mark)
+        If IO.File.Exists(Ran(ScriptPath)) Then IO.File.Delete(Ran(ScriptPath))
         Return ScriptPath
     End Function
 
+    Public Function Ran(ByVal ScriptPath As String) As String
+        Return ScriptPath & ".ran"
+    End Function
+
     ''' <summary>
-    ''' Whether the file appears within five seconds.
+    ''' Whether the script runs within five seconds.
     ''' </summary>
-    Public Function Appears(ByVal FilePath As String) As Boolean
+    Public Function HasRun(ByVal ScriptPath As String) As Boolean
         For i As Integer = 1 To 50
-            If IO.File.Exists(FilePath) Then Return True
+            If IO.File.Exists(Ran(ScriptPath)) Then Return True
             Threading.Thread.Sleep(100)
         Next
         Return False
