@@ -31,4 +31,16 @@ Public Class HomeTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATapOutsideTheMenuShutsIt()
+        Using Form As iFonz = Program.Start("")
+            Dim HomePage As Home = Program.GetField(Form, "HomePage")
+            Config.MenuPushed2 = True
+            HomePage.ShowMenu = True
+            HomePage.MouseClick(New Point(120, 20))
+            Assert.False(HomePage.ShowMenu)
+            Assert.False(Config.MenuPushed2)
+        End Using
+    End Sub
+
 End Class

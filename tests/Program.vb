@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Starts the program as its Sub Main does, on a settings file written by the test, and reaches
 ''' the private parts of the main form that the jobs run through.

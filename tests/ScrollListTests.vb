@@ -98,6 +98,24 @@ Public Class ScrollListTests
     End Sub
 
     <Fact>
+    Public Sub ATapOnASelectedRowRemovesItAndTheLastRemovedLeadsBackToTheFirstTab()
+        Dim Pictures As String = Folder()
+        Using Form As iFonz = Program.Start("")
+            Dim List As New ScrollList(New Rectangle(0, 0, 240, 294))
+            List.FilesActive = True
+            List.MultipleSelection = True
+            List.CreateList("Files", Pictures)
+            Tap(List, Row(List, 3))
+            Assert.Equal({"File: " & IO.Path.Combine(Pictures, "photo.png")}, List.AddedRows)
+
+            List.CreateList("Added", "")
+            Tap(List, Row(List, 0))
+            Assert.Empty(List.AddedRows)
+            Assert.Equal("Files", Program.GetField(List, "TypeList"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AFolderListsTheUpRowThenFoldersThenTheFilesShown()
         Dim Pictures As String = Folder()
         Using Form As iFonz = Program.Start("")
