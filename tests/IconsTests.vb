@@ -41,16 +41,7 @@ Public Class IconsTests
     End Function
 
     <Fact>
-    Public Sub ATapOnAnIconStartsItsLink()
-        Dim App As String = Program.Script("app")
-        Using Form As iFonz = StartOnIcons(App)
-            Tap(Program.GetField(Form, "IconsPage"), IconAt(0))
-            Assert.True(Program.HasRun(App))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ATapOnEmptySpaceStartsNothing()
+    Public Sub ATapOnAnIconStartsItsLinkAndATapOnEmptySpaceStartsNothing()
         Dim App As String = Program.Script("app")
         Using Form As iFonz = StartOnIcons(App)
             Dim IconsPage As Icons = Program.GetField(Form, "IconsPage")
