@@ -423,7 +423,7 @@ Public Class Settings
     ''' </summary>
     Public Sub SetSetting(ByVal Name As String, ByVal Value As String)
         ' imposta l'impostazione
-        If m_settings.Get(Name) = String.Empty Then
+        If m_settings.Get(Name) Is Nothing Then
             m_settings.Add(Name, Value)
         Else
             m_settings.Set(Name, Value)

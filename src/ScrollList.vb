@@ -215,9 +215,13 @@ Partial Public Class ScrollList
                         ' or selected rows lose their highlight.
                         Dim bisAdded As Boolean = AddedRows.Contains("File: " & curFile.FullPath)
                         If bisAdded Then
-                            g.FillRectangle(New SolidBrush(ColSelRow), rowRect)
+                            Using RowBrush As New SolidBrush(ColSelRow)
+                                g.FillRectangle(RowBrush, rowRect)
+                            End Using
                         Else
-                            g.FillRectangle(New SolidBrush(ColRowCurr), rowRect)
+                            Using RowBrush As New SolidBrush(ColRowCurr)
+                                g.FillRectangle(RowBrush, rowRect)
+                            End Using
                         End If
 
                         Dim txt As String = curFile.Name
@@ -231,7 +235,7 @@ Partial Public Class ScrollList
                             ' Each bitmap's own top-left pixel colour is given as the key, so that
                             ' corner colour is drawn transparent.
                             ia.SetColorKey(curFile.Icon.GetPixel(0, 0), curFile.Icon.GetPixel(0, 0))
-                            g.DrawImage(curFile.Icon, rectBmp, 0, 0, curFile.Icon.Width, curFile.Icon.Width, GraphicsUnit.Pixel, ia)
+                            g.DrawImage(curFile.Icon, rectBmp, 0, 0, curFile.Icon.Width, curFile.Icon.Height, GraphicsUnit.Pixel, ia)
                         Else
                             Select Case curFile.Type
                                 Case 0
@@ -302,9 +306,13 @@ Partial Public Class ScrollList
                         ' Same key format as the contact branch of MouseUp.
                         Dim bisAdded As Boolean = AddedRows.Contains("Contact: " & curContact.Name & "|" & curContact.Number)
                         If bisAdded Then
-                            g.FillRectangle(New SolidBrush(ColSelRow), rowRect)
+                            Using RowBrush As New SolidBrush(ColSelRow)
+                                g.FillRectangle(RowBrush, rowRect)
+                            End Using
                         Else
-                            g.FillRectangle(New SolidBrush(ColRowCurr), rowRect)
+                            Using RowBrush As New SolidBrush(ColRowCurr)
+                                g.FillRectangle(RowBrush, rowRect)
+                            End Using
                         End If
 
                         Utility.WriteShadowText(g, curContact.Name, FntRowBold, Color.Black, Color.White, 20.0F / DimScale, rowRect.Top, 0, 2.0F / DimScale)
@@ -336,7 +344,9 @@ Partial Public Class ScrollList
                     End If
 
                     If ListRect.Contains(rowRect.Left, rowRect.Top) Or ListRect.Contains(rowRect.Right - 1, rowRect.Bottom) Then
-                        g.FillRectangle(New SolidBrush(ColRowCurr), rowRect)
+                        Using RowBrush As New SolidBrush(ColRowCurr)
+                            g.FillRectangle(RowBrush, rowRect)
+                        End Using
 
                         ' Added keys carry the AddedRows entry after the first "-". Any "-" before
                         ' it would make the split land in the wrong place.
@@ -391,14 +401,18 @@ Partial Public Class ScrollList
             Dim yy As Integer = ListRect.Top + (Math.Abs(PosYList - ListRect.Top) * ListRect.Height) / CDbl(LastRect.Bottom - ListRect.Bottom)
             If yy < ListRect.Top Or (yy > ListRect.Top And PosYList > ListRect.Top) Then yy = ListRect.Top
             If yy + hSelector > ListRect.Bottom Then yy = ListRect.Bottom - hSelector
-            g.DrawLine(New Pen(Color.Black, 4.0F / DimScale), m_Position.Width - (2.0F / DimScale), yy, m_Position.Width - (2.0F / DimScale), yy + hSelector)
-            g.DrawLine(New Pen(ColAltRow, 2.0F / DimScale), m_Position.Width - (4.0F / DimScale), ListRect.Top, m_Position.Width - (4.0F / DimScale), ListRect.Bottom)
+            Using SelectorPen As New Pen(Color.Black, 4.0F / DimScale), TrackPen As New Pen(ColAltRow, 2.0F / DimScale)
+                g.DrawLine(SelectorPen, m_Position.Width - (2.0F / DimScale), yy, m_Position.Width - (2.0F / DimScale), yy + hSelector)
+                g.DrawLine(TrackPen, m_Position.Width - (4.0F / DimScale), ListRect.Top, m_Position.Width - (4.0F / DimScale), ListRect.Bottom)
+            End Using
         End If
 
         If Title <> String.Empty Then
             ' Title and tab bar are painted after the rows so they cover a row cut by the top
             ' edge.
-            g.FillRectangle(New SolidBrush(ColTop), 0, 0, m_Position.Width, 40.0F / DimScale)
+            Using BarBrush As New SolidBrush(ColTop)
+                g.FillRectangle(BarBrush, 0, 0, m_Position.Width, 40.0F / DimScale)
+            End Using
             Utility.WriteShadowText(g, Title.ToUpper, FntRow, ColFntBottom, ColFntBottomShadow, New Rectangle(0, 0, m_Position.Width, 40.0F / DimScale), 0, 2, True)
         End If
 
@@ -433,7 +447,9 @@ Partial Public Class ScrollList
         End If
 
         ' Painted after the rows so a row cut by the bottom edge is hidden behind the path bar.
-        g.FillRectangle(New SolidBrush(ColBottom), 0, ListRect.Bottom, m_Position.Width, m_Position.Height - ListRect.Bottom)
+        Using BarBrush As New SolidBrush(ColBottom)
+            g.FillRectangle(BarBrush, 0, ListRect.Bottom, m_Position.Width, m_Position.Height - ListRect.Bottom)
+        End Using
 
         If TypeList = "Files" Or TypeList = "Favorites" Then
             Dim pathshow As String = PathFiles

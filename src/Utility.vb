@@ -219,6 +219,7 @@ Module Utility
             Using g As Graphics = Graphics.FromImage(Immagine)
                 g.DrawIcon(Icona, 0, 0)
             End Using
+            Icona.Dispose()
         End If
 
         If Not Immagine Is Nothing Then
@@ -235,8 +236,7 @@ Module Utility
                 ' with it and the same colour is keyed out of the drawn image. With Transparent
                 ' False the background is Fuchsia but the key still applies.
                 ImmagineAttr.SetColorKey(Immagine.GetPixel(0, 0), Immagine.GetPixel(0, 0))
-                ' FitImage may return a rectangle larger than Bmp; the overhang is clipped, so the
-                ' result is always Wdt x Hgt.
+                ' FitImage keeps the whole image inside Bmp, so the result is always Wdt x Hgt.
                 g.DrawImage(Immagine, FitImage(New Size(Immagine.Width, Immagine.Height), New Size(Bmp.Width, Bmp.Height)), 0, 0, Immagine.Width, Immagine.Height, GraphicsUnit.Pixel, ImmagineAttr)
             End Using
             Immagine.Dispose()
@@ -345,13 +345,13 @@ Module Utility
             ' Example with NumCharLight 2 and CharLight 5: characters 3 to 5 are WhiteSmoke, 2 and
             ' 6 LightGray, 1 and 7 Silver, 0 and 8 DarkGray, the rest Gray.
             If CharNo >= CharLight - NumCharLight And CharNo <= CharLight Then
-                BrushNorm = New SolidBrush(Color.WhiteSmoke)
+                BrushNorm.Color = Color.WhiteSmoke
             ElseIf CharNo = CharLight - NumCharLight - 1 Or CharNo = CharLight + 1 Then
-                BrushNorm = New SolidBrush(Color.LightGray)
+                BrushNorm.Color = Color.LightGray
             ElseIf CharNo = CharLight - NumCharLight - 2 Or CharNo = CharLight + 2 Then
-                BrushNorm = New SolidBrush(Color.Silver)
+                BrushNorm.Color = Color.Silver
             ElseIf CharNo = CharLight - NumCharLight - 3 Or CharNo = CharLight + 3 Then
-                BrushNorm = New SolidBrush(Color.DarkGray)
+                BrushNorm.Color = Color.DarkGray
             End If
 
             If StrDraw = " " Then
@@ -363,6 +363,7 @@ Module Utility
 
 
             g.DrawString(StrDraw, Fnt, BrushNorm, PosTex.X, PosTex.Y)
+            BrushNorm.Dispose()
 
             PosTex = New Point(PosTex.X + StringSize.Width, PosTex.Y)
 
@@ -399,9 +400,11 @@ Module Utility
     'Scrive un testo con ombra
     Public Sub WriteShadowText(ByRef g As Graphics, ByVal Txt As String, ByVal Fnt As Font, ByVal Col As Color, ByVal Shadow As Color, ByVal X As Integer, ByVal Y As Integer, ByVal OffsetX As Integer, ByVal OffsetY As Integer)
         'Write cloneText
-        g.DrawString(Txt, Fnt, New SolidBrush(Shadow), X + OffsetX, Y + OffsetY)
-        ' The shadow is drawn first so the text covers it.
-        g.DrawString(Txt, Fnt, New SolidBrush(Col), X, Y)
+        Using ShadowBrush As New SolidBrush(Shadow), TextBrush As New SolidBrush(Col)
+            g.DrawString(Txt, Fnt, ShadowBrush, X + OffsetX, Y + OffsetY)
+            ' The shadow is drawn first so the text covers it.
+            g.DrawString(Txt, Fnt, TextBrush, X, Y)
+        End Using
     End Sub
 
     'Scrive un testo con ombra (Metodo che serve per scrivere testo multiriga)
@@ -417,8 +420,10 @@ Module Utility
         Dim TextRectangleShadow As New Rectangle(TxtRect.X + OffsetX, TxtRect.Y + OffsetY, TxtRect.Width, TxtRect.Height)
 
         'Write cloneText
-        g.DrawString(Txt, Fnt, New SolidBrush(Shadow), TextRectangleShadow, Strfrmt)
-        g.DrawString(Txt, Fnt, New SolidBrush(Col), TxtRect, Strfrmt)
+        Using ShadowBrush As New SolidBrush(Shadow), TextBrush As New SolidBrush(Col)
+            g.DrawString(Txt, Fnt, ShadowBrush, TextRectangleShadow, Strfrmt)
+            g.DrawString(Txt, Fnt, TextBrush, TxtRect, Strfrmt)
+        End Using
     End Sub
 
     'Run an app
@@ -431,7 +436,7 @@ Module Utility
                 If Link.StartsWith("call:") Then
                     Dim Caller As New Microsoft.WindowsMobile.Telephony.Phone
                     ' Only the text between the first and second colon is dialled. Errors here and
-                    ' in starting a process are swallowed below.
+                    ' in starting a process are shown below.
                     Caller.Talk(Link.Split(":"c)(1), False)
                     Caller = Nothing
                 Else
@@ -443,7 +448,7 @@ Module Utility
                 End If
 
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Error")
             End Try
         Else
             MessageBox.Show("File """ & Link & """ not exist!", "Error")
@@ -457,7 +462,7 @@ Module Utility
         Dim Risultato As Point
 
         'Muove il form per raggiungere la destinazione
-        If Math.Abs(PosNow.X) <> PosEnd.X Then
+        If PosNow.X <> PosEnd.X Then
             If PosNow.X > PosEnd.X Then
                 Risultato.X = -Speed
             Else
@@ -465,7 +470,7 @@ Module Utility
             End If
         End If
 
-        If Math.Abs(PosNow.Y) <> PosEnd.Y Then
+        If PosNow.Y <> PosEnd.Y Then
             If PosNow.Y > PosEnd.Y Then
                 Risultato.Y = -Speed
             Else
@@ -480,21 +485,21 @@ Module Utility
     Public Function FitImage(ByVal ImageSize As Size, ByVal SpaceSize As Size) As Rectangle
         ' paso 0 -- dichiaro le variabili che userò in seguito
         Dim Wdt As Integer
-        ' In every branch one side is set to the matching side of the space, and the other follows
-        ' the aspect ratio with integer division. The result can exceed the space on one axis and
-        ' start at a negative offset. A zero image width or height throws DivideByZeroException.
-        ' Square images and square spaces take the Else branches.
+        ' In every branch one side is set to the matching side of the space, or to less where the
+        ' other side would then exceed the space, and the other follows the aspect ratio with
+        ' integer division, so the result fits inside the space. A zero image width or height
+        ' throws DivideByZeroException. Square images and square spaces take the Else branches.
         Dim Hgt As Integer
 
         ' paso 1 -- Controllo se la foto è orizzontale o no
         If ImageSize.Width > ImageSize.Height Then
             If SpaceSize.Width > SpaceSize.Height Then
-                ' Worked example: image 200x100 into an 80x60 space. Height is forced to the space
-                ' height, 60, and width follows the ratio, 200*60\100 = 120, so the rectangle is
-                ' (-20, 0, 120, 60) and overhangs the space. An 80x40 space gives exactly (0, 0,
-                ' 80, 40).
+                ' Worked example: image 200x100 into an 80x60 space. The width of the space gives
+                ' height 100*80\200 = 40, which fits, and width 200*40\100 = 80, so the rectangle
+                ' is (0, 10, 80, 40). Into an 80x30 space the height is cut to 30 and the width
+                ' follows, 60, giving (10, 0, 60, 30).
                 Hgt = (ImageSize.Height * SpaceSize.Width) \ ImageSize.Width
-                If Hgt <> SpaceSize.Height Then Hgt = SpaceSize.Height
+                If Hgt > SpaceSize.Height Then Hgt = SpaceSize.Height
                 Wdt = (ImageSize.Width * Hgt) \ ImageSize.Height
             Else
                 ' Landscape image into a portrait or square space, e.g. 200x100 into 40x80: width
@@ -505,14 +510,14 @@ Module Utility
             End If
         Else
             If SpaceSize.Width > SpaceSize.Height Then
-                ' Portrait image into a landscape space, e.g. 100x200 into 80x40: width becomes 80
-                ' and height 200*80\100 = 160, giving (0, -60, 80, 160).
+                ' Portrait image into a landscape space, e.g. 100x200 into 80x40: width 100*40\200
+                ' = 20 and height 200*20\100 = 40, giving (30, 0, 20, 40).
                 Wdt = (ImageSize.Width * SpaceSize.Height) \ ImageSize.Height
-                If Wdt <> SpaceSize.Width Then Wdt = SpaceSize.Width
+                If Wdt > SpaceSize.Width Then Wdt = SpaceSize.Width
                 Hgt = (ImageSize.Height * Wdt) \ ImageSize.Width
             Else
                 Hgt = (ImageSize.Height * SpaceSize.Width) \ ImageSize.Width
-                If Hgt <> SpaceSize.Height Then Hgt = SpaceSize.Height
+                If Hgt > SpaceSize.Height Then Hgt = SpaceSize.Height
                 Wdt = (ImageSize.Width * Hgt) \ ImageSize.Height
             End If
         End If

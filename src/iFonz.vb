@@ -162,8 +162,11 @@ Partial Public Class iFonz
             WindowsBmp = Nothing
         End If
         ' The desktop is captured again on every activation and becomes the back page, so slides
-        ' reveal the current desktop. The old capture is disposed first.
-        WindowsBmp = CType(Utility.GetScreenshot(Me.CreateGraphics, Screen.PrimaryScreen.Bounds).Clone, Bitmap)
+        ' reveal the current desktop. The old capture is disposed first, and so are the form's
+        ' graphics and the capture that the copy is taken from.
+        Using FormGraphics As Graphics = Me.CreateGraphics, Shot As Bitmap = Utility.GetScreenshot(FormGraphics, Screen.PrimaryScreen.Bounds)
+            WindowsBmp = CType(Shot.Clone, Bitmap)
+        End Using
         BackPage = "Windows"
         Select Case FrontPage
             Case "Home" : HomePage.DrawBmp()
@@ -452,7 +455,7 @@ Partial Public Class iFonz
                         Utility.DrawAlpha(gr, Config.InfoStartBackBmp, 100, 0, FormSize.Height - Config.InfoStartBackBmp.Height)
                         ' The text is centred vertically on the strip. With form height 294, strip
                         ' 30 and text 14 px, it sits at y = 294 - 30 + 8 = 272.
-                        gr.DrawString(Config.InfoStartText, FntMenu, New SolidBrush(Color.White), _
+                        gr.DrawString(Config.InfoStartText, FntMenu, Brushes.White, _
                             Config.InfoStartPos, _
                             FormSize.Height - Config.InfoStartBackBmp.Height + _
                             (Config.InfoStartBackBmp.Height - InfoSize.Height) / 2)
@@ -489,9 +492,9 @@ Partial Public Class iFonz
     Private Sub iFonz_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         ' Moves over the soft-button row and below it are ignored.
         If e.Y > Config.MenuRect1.Top Then Exit Sub
-        ' A drag must exceed the 4 / DimScale dead zone on both axes before it counts.
-        If Math.Abs(e.X - MouseIni.X) < 4 / Config.DimScale Then Exit Sub
-        If Math.Abs(e.Y - MouseIni.Y) < 4 / Config.DimScale Then Exit Sub
+        ' A drag counts once it leaves the 4 / DimScale dead zone on either axis.
+        If Math.Abs(e.X - MouseIni.X) < 4 / Config.DimScale _
+        And Math.Abs(e.Y - MouseIni.Y) < 4 / Config.DimScale Then Exit Sub
         ' An empty MouseIni means no drag is in progress.
         If MouseIni.IsEmpty Then Exit Sub
         Select Case FrontPage

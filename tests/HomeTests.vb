@@ -32,6 +32,18 @@ Public Class HomeTests
     End Sub
 
     <Fact>
+    Public Sub ALevelSwipeToTheLeftActsAsTheLeftKey()
+        Using Form As iFonz = Program.Start("")
+            Program.Ticks(Form, 10)
+            ' Down, then a move 50 pixels to the left on the same line, raised as the form's events.
+            Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+            GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(Form, {New MouseEventArgs(MouseButtons.Left, 1, 200, 100, 0)})
+            GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(Form, {New MouseEventArgs(MouseButtons.Left, 1, 150, 100, 0)})
+            Assert.True(Config.MenuPushed1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ATapOutsideTheMenuShutsIt()
         Using Form As iFonz = Program.Start("")
             Dim HomePage As Home = Program.GetField(Form, "HomePage")

@@ -1,12 +1,17 @@
 Public Class ScrollListTests
 
     ''' <summary>
-    ''' A folder beside the tests with a sub-folder, a picture and a text file.
+    ''' A folder beside the tests with a sub-folder, a picture and a text file. The picture is red,
+    ''' twice as wide as high, with a blue top-left pixel: the colour its icon is keyed with.
     ''' </summary>
     Private Function Folder() As String
         Dim FolderPath As String = IO.Path.Combine(Program.Dir, "pictures")
         IO.Directory.CreateDirectory(IO.Path.Combine(FolderPath, "sub"))
-        Using Picture As New Bitmap(16, 16)
+        Using Picture As New Bitmap(32, 16)
+            Using g As Graphics = Graphics.FromImage(Picture)
+                g.Clear(Color.Red)
+            End Using
+            Picture.SetPixel(0, 0, Color.Blue)
             Picture.Save(IO.Path.Combine(FolderPath, "photo.png"), Imaging.ImageFormat.Png)
         End Using
         IO.File.WriteAllText(IO.Path.Combine(FolderPath, "notes.txt"), "notes")
@@ -58,7 +63,7 @@ Public Class ScrollListTests
     Public Sub AddingMakesAnIconOfEachFileAndContactPicked()
         Dim Pictures As String = Folder()
         IO.File.WriteAllText(IO.Path.Combine(Program.Dir, "Contacts.txt"), "Ann Lee;555 0101;;;")
-        Using Form As iFonz = Program.Start("<StartWithIcons Value=""True"" />")
+        Using Form As iFonz = Program.Start("<StartWithIcons Value=""True"" /><IconWidth Value=""96"" /><IconHeight Value=""64"" />")
             Dim List As ScrollList = OpenList(Form, 5)
             Assert.Equal(New Point(0, 0), List.Position.Location)
 
@@ -75,6 +80,11 @@ Public Class ScrollListTests
             Assert.Equal(IO.Path.Combine(Pictures, "photo.png"), Added.Icons(0).Link)
             Assert.Equal(IO.Path.Combine(Program.Dir, "IconsCache", "photo" & Added.Icons(0).Link.Length & ".png"), Added.Icons(0).Image)
             Assert.NotNull(Added.Icons(0).BitmapImage)
+            ' The picture fits inside the wider icon, on the keyed ground above and below it.
+            Using Cached As New Bitmap(Added.Icons(0).Image)
+                Assert.Equal(Color.Blue.ToArgb, Cached.GetPixel(48, 2).ToArgb)
+                Assert.Equal(Color.Red.ToArgb, Cached.GetPixel(48, 32).ToArgb)
+            End Using
             Assert.Equal("Ann Lee", Added.Icons(1).Name)
             Assert.Equal("Call:555 0101", Added.Icons(1).Link)
         End Using
