@@ -273,9 +273,9 @@ Partial Public Class Icons
                     ' relative to the menu background. "/" yields a Double, which converts to
                     ' Integer rounding half to even: with DimScale 2, 15 becomes 8 and 5 becomes
                     ' 2.
-                    Dim RectMenu1 As New Rectangle(15 / Config.DimScale, 5 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu1.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If RectMenu1.Contains(PosMouse) Then
+                    Dim RectAdd As New Rectangle(15 / Config.DimScale, 5 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectAdd.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If RectAdd.Contains(PosMouse) Then
                         AddActive = True
                         ShowMenu = False
                         Config.MenuPushed2 = False
@@ -283,10 +283,10 @@ Partial Public Class Icons
                         Return
                     End If
 
-                    Dim RectMenu5 As New Rectangle(15 / Config.DimScale, 85 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu5.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    Dim RectRename As New Rectangle(15 / Config.DimScale, 85 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectRename.Offset(RectBackMenu.Left, RectBackMenu.Top)
                     ' Rename, customise, move and delete need at least one icon.
-                    If Config.SettingsOps.Icons.Count > 0 And RectMenu5.Contains(PosMouse) Then
+                    If Config.SettingsOps.Icons.Count > 0 And RectRename.Contains(PosMouse) Then
                         RenActive = True
                         ShowMenu = False
                         Config.MenuPushed2 = False
@@ -294,9 +294,9 @@ Partial Public Class Icons
                         Return
                     End If
 
-                    Dim RectMenu2 As New Rectangle(15 / Config.DimScale, 155 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu2.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If Config.SettingsOps.Icons.Count > 0 And RectMenu2.Contains(PosMouse) Then
+                    Dim RectCustomize As New Rectangle(15 / Config.DimScale, 155 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectCustomize.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If Config.SettingsOps.Icons.Count > 0 And RectCustomize.Contains(PosMouse) Then
                         CustActive = True
                         ShowMenu = False
                         Config.MenuPushed2 = False
@@ -304,9 +304,9 @@ Partial Public Class Icons
                         Return
                     End If
 
-                    Dim RectMenu6 As New Rectangle(15 / Config.DimScale, 230 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu6.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If Config.SettingsOps.Icons.Count > 0 And RectMenu6.Contains(PosMouse) Then
+                    Dim RectMove As New Rectangle(15 / Config.DimScale, 230 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectMove.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If Config.SettingsOps.Icons.Count > 0 And RectMove.Contains(PosMouse) Then
                         ' Unlike the other modes, move does not call InitializeIcons here.
                         MoveActive = True
                         ShowMenu = False
@@ -314,9 +314,9 @@ Partial Public Class Icons
                         Return
                     End If
 
-                    Dim RectMenu3 As New Rectangle(15 / Config.DimScale, 305 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu3.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If Config.SettingsOps.Icons.Count > 0 And RectMenu3.Contains(PosMouse) Then
+                    Dim RectDelete As New Rectangle(15 / Config.DimScale, 305 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectDelete.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If Config.SettingsOps.Icons.Count > 0 And RectDelete.Contains(PosMouse) Then
                         DelActive = True
                         ShowMenu = False
                         Config.MenuPushed2 = False
@@ -324,36 +324,36 @@ Partial Public Class Icons
                         Return
                     End If
 
-                    Dim RectMenu4 As New Rectangle(240 / Config.DimScale, 85 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu4.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If RectMenu4.Contains(PosMouse) Then
+                    Dim RectSettings As New Rectangle(240 / Config.DimScale, 85 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectSettings.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If RectSettings.Contains(PosMouse) Then
                         Utility.OpenSettings()
                         ShowMenu = False
                         Config.MenuPushed2 = False
                         Return
                     End If
 
-                    Dim RectMenu8 As New Rectangle(240 / Config.DimScale, 155 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu8.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If RectMenu8.Contains(PosMouse) Then
+                    Dim RectDonate As New Rectangle(240 / Config.DimScale, 155 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectDonate.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If RectDonate.Contains(PosMouse) Then
                         Utility.Donate()
                         ShowMenu = False
                         Config.MenuPushed2 = False
                         Return
                     End If
 
-                    Dim RectMenu7 As New Rectangle(240 / Config.DimScale, 230 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu7.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If RectMenu7.Contains(PosMouse) Then
+                    Dim RectAbout As New Rectangle(240 / Config.DimScale, 230 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectAbout.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If RectAbout.Contains(PosMouse) Then
                         Utility.ShowAbout()
                         ShowMenu = False
                         Config.MenuPushed2 = False
                         Return
                     End If
 
-                    Dim RectMenu101 As New Rectangle(240 / Config.DimScale, 305 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
-                    RectMenu101.Offset(RectBackMenu.Left, RectBackMenu.Top)
-                    If RectMenu101.Contains(PosMouse) Then
+                    Dim RectExit As New Rectangle(240 / Config.DimScale, 305 / Config.DimScale, 210 / Config.DimScale, 70 / Config.DimScale)
+                    RectExit.Offset(RectBackMenu.Left, RectBackMenu.Top)
+                    If RectExit.Contains(PosMouse) Then
                         iFonz.Close()
                         ShowMenu = False
                         Config.MenuPushed2 = False
