@@ -350,7 +350,7 @@ Partial Public Class ScrollList
 
                         ' Added keys carry the AddedRows entry after the first "-". Any "-" before
                         ' it would make the split land in the wrong place.
-                        Dim txtComplete As String = ListRows.Keys(i).ToString.Trim
+                        Dim txtComplete As String = ListRows.Keys(i).Trim
                         Dim ind As Integer = txtComplete.IndexOf("-")
                         Dim txtName As String = txtComplete
                         If ind >= 0 Then
@@ -393,16 +393,16 @@ Partial Public Class ScrollList
         If Not ListRows Is Nothing AndAlso ListRows.Count > NumRowsScreen Then
             ' Thumb height is the list height shared among rows, at least 10/DimScale. For
             ' example, 300 pixels and 60 rows give 5, which is raised to the minimum.
-            Dim hSelector As Integer = (ListRect.Height / CDbl(ListRows.Count))
+            Dim hSelector As Integer = ListRect.Height / ListRows.Count
             If hSelector < 10.0F / DimScale Then hSelector = 10.0F / DimScale
             ' Maps the scroll offset onto the track: halfway through the scrollable distance puts
             ' the thumb at ListRect.Top plus half the list height. The next two lines keep it
             ' inside the track and pin it to the top when pulled past the start.
-            Dim yy As Integer = ListRect.Top + (Math.Abs(PosYList - ListRect.Top) * ListRect.Height) / CDbl(LastRect.Bottom - ListRect.Bottom)
-            If yy < ListRect.Top Or (yy > ListRect.Top And PosYList > ListRect.Top) Then yy = ListRect.Top
-            If yy + hSelector > ListRect.Bottom Then yy = ListRect.Bottom - hSelector
+            Dim SelectorTop As Integer = ListRect.Top + (Math.Abs(PosYList - ListRect.Top) * ListRect.Height) / (LastRect.Bottom - ListRect.Bottom)
+            If SelectorTop < ListRect.Top Or (SelectorTop > ListRect.Top And PosYList > ListRect.Top) Then SelectorTop = ListRect.Top
+            If SelectorTop + hSelector > ListRect.Bottom Then SelectorTop = ListRect.Bottom - hSelector
             Using SelectorPen As New Pen(Color.Black, 4.0F / DimScale), TrackPen As New Pen(ColAltRow, 2.0F / DimScale)
-                g.DrawLine(SelectorPen, m_Position.Width - (2.0F / DimScale), yy, m_Position.Width - (2.0F / DimScale), yy + hSelector)
+                g.DrawLine(SelectorPen, m_Position.Width - (2.0F / DimScale), SelectorTop, m_Position.Width - (2.0F / DimScale), SelectorTop + hSelector)
                 g.DrawLine(TrackPen, m_Position.Width - (4.0F / DimScale), ListRect.Top, m_Position.Width - (4.0F / DimScale), ListRect.Bottom)
             End Using
         End If
