@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 Partial Public Class iFonz
     Inherits System.Windows.Forms.Form
 
@@ -15,7 +13,6 @@ Partial Public Class iFonz
     Private MenuPush1 As Bitmap
     Private MenuPush2 As Bitmap
     Private FntMenu As Font
-    Private StrFormCenter As StringFormat
     Private FrontPage As String = String.Empty
     Private BackPage As String = String.Empty
     Private MouseIni As Point = New Point
