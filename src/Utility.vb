@@ -304,8 +304,6 @@ Module Utility
         Dim textVar As String = String.Empty
         Dim PosY As Integer = Pos.Y
 
-        textVar = String.Empty
-
         'Write label
         Dim Size As Size
 
@@ -483,7 +481,6 @@ Module Utility
 
     'Fit image in a rectangle spaces
     Public Function FitImage(ByVal ImageSize As Size, ByVal SpaceSize As Size) As Rectangle
-        ' paso 0 -- dichiaro le variabili che userò in seguito
         Dim Wdt As Integer
         ' In every branch one side is set to the matching side of the space, or to less where the
         ' other side would then exceed the space, and the other follows the aspect ratio with
@@ -491,7 +488,7 @@ Module Utility
         ' throws DivideByZeroException. Square images and square spaces take the Else branches.
         Dim Hgt As Integer
 
-        ' paso 1 -- Controllo se la foto è orizzontale o no
+        ' Controllo se la foto è orizzontale o no
         If ImageSize.Width > ImageSize.Height Then
             If SpaceSize.Width > SpaceSize.Height Then
                 ' Worked example: image 200x100 into an 80x60 space. The width of the space gives
