@@ -286,7 +286,7 @@ Module Utility
                 Dim hdcLayeredUiElement As IntPtr = g.GetHdc
                 Dim blend As New BlendFunction
                 blend.BlendOp = BlendOperation.AC_SRC_OVER
-                blend.BlendFlags = 0
+                blend.BlendFlags = BlendFlags.Zero
                 blend.SourceConstantAlpha = CByte(transp)
                 ' AlphaFormat 0 ignores per-pixel alpha and applies transp to the whole image: 0
                 ' skips drawing, 255 copies it opaque.
